@@ -671,11 +671,11 @@ Public Class FileImport
                 ' 24-hour text, so 2:05:00 PM becomes 14:05:00.
                 pFeature.Value(4) = Format(CDate(VRecordTypeArray.GetValue(vColumnListID(2))), "HH:mm:ss")
                 pFeature.Value(5) = VRecordTypeArray.GetValue(vColumnListID(3))
-                pFeature.Value(6) = VRecordTypeArray.GetValue(vColumnListID(4))
-                pFeature.Value(7) = VRecordTypeArray.GetValue(vColumnListID(5))
+                pFeature.Value(6) = VRecordTypeArray.GetValue(vColumnListID(5))
+                pFeature.Value(7) = VRecordTypeArray.GetValue(vColumnListID(4))
                 If Not vColumnListID(6) = -1 Then
-                    pFeature.Value(8) = VRecordTypeArray.GetValue(vColumnListID(6))
-                    pFeature.Value(9) = VRecordTypeArray.GetValue(vColumnListID(7))
+                    pFeature.Value(8) = VRecordTypeArray.GetValue(vColumnListID(7))
+                    pFeature.Value(9) = VRecordTypeArray.GetValue(vColumnListID(6))
                 End If
                 pFeature.Store()
             End If

@@ -13,7 +13,7 @@ Public Class FilterForm
 #End Region
 
 #Region "Registry keys"
-    Private Const RegRoot As String = "SOFTWARE\\ExampleOrg\\ArgosTools"
+    Private Const RegRoot As String = "SOFTWARE\\DrasaTec\\ArgosTools"
 #End Region
 
     Public Sub New()
