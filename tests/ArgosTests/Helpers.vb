@@ -17,6 +17,7 @@ Friend Class Dialogs
     Private ReadOnly m_timer As New Timer With {.Interval = 50}
     Private ReadOnly m_answers As Queue(Of Action(Of Form))
     Private ReadOnly m_seen As New HashSet(Of Form)
+    Private m_running As Integer
     ''' <summary>The title and text of each form seen, in order.</summary>
     Public ReadOnly Seen As New List(Of String)
 
@@ -35,7 +36,13 @@ Friend Class Dialogs
                 ' A message box draws its text; Mono keeps it in a field.
                 Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Seen.Add(f.Text & ": " & If(text Is Nothing, "", text.GetValue(f)))
-                If m_answers.Count > 0 Then m_answers.Dequeue()(f) Else f.Close()
+                ' The answer runs from the form's message loop, so a dialog it opens is answered too.
+                Dim answer As Action(Of Form) = If(m_answers.Count > 0, m_answers.Dequeue(), Sub(form) form.Close())
+                m_running += 1
+                f.BeginInvoke(Sub()
+                                  answer(f)
+                                  m_running -= 1
+                              End Sub)
                 Return
             End If
         Next
@@ -43,9 +50,18 @@ Friend Class Dialogs
 
     Public ReadOnly Property Pending() As Integer
         Get
-            Return m_answers.Count
+            Return m_answers.Count + m_running
         End Get
     End Property
+
+    ''' <summary>Pumps messages until every answer is used, for windows that are not modal.</summary>
+    Public Sub Wait()
+        Dim until As Date = Now.AddSeconds(10)
+        While Pending > 0 AndAlso Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_timer.Dispose()
