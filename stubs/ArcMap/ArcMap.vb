@@ -37,8 +37,8 @@ Public Class MainWindow
         Text = "ArcMap"
         Width = 900
         Height = 600
-        Dim bar As New ToolStrip With {.Dock = DockStyle.Top}
         Dim toolBar As New ArgosTools.ArgosToolsToolBar
+        Dim bar As New ToolStrip With {.Dock = DockStyle.Top, .Name = toolBar.Name, .Text = toolBar.Caption}
         For pos As Integer = 0 To toolBar.ItemCount - 1
             Dim item As New ItemDef
             toolBar.GetItemInfo(pos, item)

@@ -8,7 +8,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Enum esriFieldType
         esriFieldTypeSmallInteger = 0
         esriFieldTypeInteger = 1
-        esriFieldTypeSingle = 2
         esriFieldTypeDouble = 3
         esriFieldTypeString = 4
         esriFieldTypeDate = 5
@@ -34,13 +33,11 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriSelectionOption
         esriSelectionOptionNormal = 1
-        esriSelectionOptionOnlyOne = 2
         esriSelectionOptionEmpty = 3
     End Enum
 
     Public Interface IGeometryDef
         ReadOnly Property GeometryType() As esriGeometryType
-        ReadOnly Property HasM() As Boolean
         ReadOnly Property SpatialReference() As ISpatialReference
     End Interface
 
@@ -58,7 +55,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private m_grid As Double() = {}
 
         Public Property GeometryType As esriGeometryType Implements IGeometryDef.GeometryType, IGeometryDefEdit.GeometryType
-        Public Property HasM As Boolean Implements IGeometryDef.HasM, IGeometryDefEdit.HasM
+        Public Property HasM As Boolean Implements IGeometryDefEdit.HasM
         Public Property HasZ As Boolean Implements IGeometryDefEdit.HasZ
         Public Property SpatialReference As ISpatialReference Implements IGeometryDef.SpatialReference, IGeometryDefEdit.SpatialReference
 
@@ -281,7 +278,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface ITable
         ReadOnly Property Fields() As IFields
-        Function FindField(ByVal Name As String) As Integer
         Function CreateRow() As IRow
     End Interface
 

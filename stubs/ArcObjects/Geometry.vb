@@ -5,9 +5,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Enum esriGeometryType
         esriGeometryNull = 0
         esriGeometryPoint = 1
-        esriGeometryMultipoint = 2
         esriGeometryPolyline = 3
-        esriGeometryPolygon = 4
     End Enum
 
     Public Enum esriSRGeoCSType
@@ -15,7 +13,6 @@ Namespace ESRI.ArcGIS.Geometry
     End Enum
 
     Public Interface IGeometry
-        ReadOnly Property GeometryType() As esriGeometryType
     End Interface
 
     Public Interface IPoint
@@ -29,51 +26,19 @@ Namespace ESRI.ArcGIS.Geometry
     ''' <summary>A geometry that a row can keep a copy of.</summary>
     Public MustInherit Class Geometry
         Implements IGeometry
-        Public MustOverride ReadOnly Property GeometryType() As esriGeometryType Implements IGeometry.GeometryType
         Friend MustOverride Function Copy() As Geometry
     End Class
 
     Public Class Point
         Inherits Geometry
         Implements IPoint
-        Private m_x, m_y, m_m As Double
-
-        Public Overrides ReadOnly Property GeometryType() As esriGeometryType
-            Get
-                Return esriGeometryType.esriGeometryPoint
-            End Get
-        End Property
-
-        Public Property X() As Double Implements IPoint.X
-            Get
-                Return m_x
-            End Get
-            Set(ByVal value As Double)
-                m_x = value
-            End Set
-        End Property
-
-        Public Property Y() As Double Implements IPoint.Y
-            Get
-                Return m_y
-            End Get
-            Set(ByVal value As Double)
-                m_y = value
-            End Set
-        End Property
-
-        Public Property M() As Double Implements IPoint.M
-            Get
-                Return m_m
-            End Get
-            Set(ByVal value As Double)
-                m_m = value
-            End Set
-        End Property
+        Public Property X As Double Implements IPoint.X
+        Public Property Y As Double Implements IPoint.Y
+        Public Property M As Double Implements IPoint.M
 
         Public Sub PutCoords(ByVal X As Double, ByVal Y As Double) Implements IPoint.PutCoords
-            m_x = X
-            m_y = Y
+            Me.X = X
+            Me.Y = Y
         End Sub
 
         Friend Overrides Function Copy() As Geometry
@@ -104,13 +69,6 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits Geometry
         Implements IPolyline, IPointCollection, IMAware
         Private m_points As New List(Of IPoint)
-        Private m_mAware As Boolean
-
-        Public Overrides ReadOnly Property GeometryType() As esriGeometryType
-            Get
-                Return esriGeometryType.esriGeometryPolyline
-            End Get
-        End Property
 
         Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
             Dim pt As IPoint = CType(inPoint, Point).Copy()
@@ -135,14 +93,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public Property MAware() As Boolean Implements IMAware.MAware
-            Get
-                Return m_mAware
-            End Get
-            Set(ByVal value As Boolean)
-                m_mAware = value
-            End Set
-        End Property
+        Public Property MAware As Boolean Implements IMAware.MAware
 
         Friend Overrides Function Copy() As Geometry
             Dim c As Polyline = MemberwiseClone()

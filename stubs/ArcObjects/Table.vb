@@ -47,7 +47,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Select Case FieldList.Field(index).Type
                 Case esriFieldType.esriFieldTypeSmallInteger : Return 0S
                 Case esriFieldType.esriFieldTypeInteger : Return 0
-                Case esriFieldType.esriFieldTypeSingle, esriFieldType.esriFieldTypeDouble : Return 0.0
+                Case esriFieldType.esriFieldTypeDouble : Return 0.0
                 Case esriFieldType.esriFieldTypeString : Return ""
                 Case esriFieldType.esriFieldTypeGeometry : Return Nothing
                 Case Else : Return DBNull.Value
@@ -60,7 +60,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Select Case FieldList.Field(index).Type
                 Case esriFieldType.esriFieldTypeSmallInteger : Return CShort(value)
                 Case esriFieldType.esriFieldTypeInteger : Return CInt(value)
-                Case esriFieldType.esriFieldTypeSingle, esriFieldType.esriFieldTypeDouble : Return CDbl(value)
+                Case esriFieldType.esriFieldTypeDouble : Return CDbl(value)
                 Case esriFieldType.esriFieldTypeString : Return CStr(value)
                 Case esriFieldType.esriFieldTypeDate : Return CDate(value)
                 Case esriFieldType.esriFieldTypeOID : Throw New InvalidOperationException("The OID field is not editable")
@@ -87,7 +87,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public Function FindField(ByVal Name As String) As Integer Implements IFeatureClass.FindField, ITable.FindField
+        Public Function FindField(ByVal Name As String) As Integer Implements IFeatureClass.FindField
             Return FieldList.FindField(Name)
         End Function
 
@@ -126,9 +126,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet Implements IFeatureClass.Select
             Dim selection As New SelectionSet(Me)
             If selOption <> esriSelectionOption.esriSelectionOptionEmpty Then
-                Dim found As List(Of Integer) = Matching(QueryFilter)
-                If selOption = esriSelectionOption.esriSelectionOptionOnlyOne Then found = found.Take(1).ToList()
-                found.ForEach(AddressOf selection.Add)
+                Matching(QueryFilter).ForEach(AddressOf selection.Add)
             End If
             Return selection
         End Function
