@@ -132,23 +132,39 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Sub
     End Class
 
+    ''' <summary>Opens the one workspace kept for a path by its kind of factory.</summary>
+    Public MustInherit Class WorkspaceFactory
+        Implements IWorkspaceFactory
+        Private ReadOnly m_progID As String
+        Private ReadOnly m_type As esriWorkspaceType
+
+        Protected Sub New(ByVal progID As String, ByVal type As esriWorkspaceType)
+            m_progID = progID
+            m_type = type
+        End Sub
+
+        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
+            Return Workspace.Open(m_progID, fileName)
+        End Function
+
+        Public ReadOnly Property WorkspaceType() As esriWorkspaceType Implements IWorkspaceFactory.WorkspaceType
+            Get
+                Return m_type
+            End Get
+        End Property
+    End Class
+
 End Namespace
 
 Namespace ESRI.ArcGIS.DataSourcesFile
 
     Public Class ShapefileWorkspaceFactory
-        Implements IWorkspaceFactory
+        Inherits WorkspaceFactory
         Friend Const ProgID As String = "esriDataSourcesFile.ShapefileWorkspaceFactory"
 
-        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Return Workspace.Open(ProgID, fileName)
-        End Function
-
-        Public ReadOnly Property WorkspaceType() As esriWorkspaceType Implements IWorkspaceFactory.WorkspaceType
-            Get
-                Return esriWorkspaceType.esriFileSystemWorkspace
-            End Get
-        End Property
+        Public Sub New()
+            MyBase.New(ProgID, esriWorkspaceType.esriFileSystemWorkspace)
+        End Sub
     End Class
 
 End Namespace
@@ -156,18 +172,12 @@ End Namespace
 Namespace ESRI.ArcGIS.DataSourcesGDB
 
     Public Class AccessWorkspaceFactory
-        Implements IWorkspaceFactory
+        Inherits WorkspaceFactory
         Friend Const ProgID As String = "esriDataSourcesGDB.AccessWorkspaceFactory"
 
-        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Return Workspace.Open(ProgID, fileName)
-        End Function
-
-        Public ReadOnly Property WorkspaceType() As esriWorkspaceType Implements IWorkspaceFactory.WorkspaceType
-            Get
-                Return esriWorkspaceType.esriLocalDatabaseWorkspace
-            End Get
-        End Property
+        Public Sub New()
+            MyBase.New(ProgID, esriWorkspaceType.esriLocalDatabaseWorkspace)
+        End Sub
     End Class
 
 End Namespace
