@@ -131,17 +131,22 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return selection
         End Function
 
+        ''' <summary>The geometry field, Nothing in a table.</summary>
+        Friend ReadOnly Property ShapeField() As IField
+            Get
+                Return FieldList.List.Find(Function(f) f.Type = esriFieldType.esriFieldTypeGeometry)
+            End Get
+        End Property
+
         Public ReadOnly Property ShapeFieldName() As String Implements IFeatureClass.ShapeFieldName
             Get
-                Dim shape As IField = FieldList.List.Find(Function(f) f.Type = esriFieldType.esriFieldTypeGeometry)
-                Return If(shape Is Nothing, "", shape.Name)
+                Return If(ShapeField Is Nothing, "", ShapeField.Name)
             End Get
         End Property
 
         Public ReadOnly Property ShapeType() As esriGeometryType Implements IFeatureClass.ShapeType
             Get
-                Dim shape As IField = FieldList.List.Find(Function(f) f.Type = esriFieldType.esriFieldTypeGeometry)
-                Return If(shape Is Nothing, esriGeometryType.esriGeometryNull, shape.GeometryDef.GeometryType)
+                Return If(ShapeField Is Nothing, esriGeometryType.esriGeometryNull, ShapeField.GeometryDef.GeometryType)
             End Get
         End Property
 
@@ -219,7 +224,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Private ReadOnly Property ShapeIndex() As Integer
             Get
-                Return m_table.FindField(m_table.ShapeFieldName)
+                Return m_table.FieldList.List.IndexOf(m_table.ShapeField)
             End Get
         End Property
 
