@@ -71,10 +71,10 @@ Public Class Track
                 pFeature = pRow
                 pPoint = pFeature.ShapeCopy
                 ' M takes the distance before this point's own Distance is added. For example,
-                ' distances 5, 3, 2 give M values 0, 5, 8, so the last point's Distance is never
-                ' used.
+                ' distances 5, 3, 2 give M values 0, 5, 8, so the last point's Distance, Null in a
+                ' personal geodatabase, is never used.
                 pPoint.M = dTotalTime
-                dTotalTime = dTotalTime + pFeature.Value(pFeature.Fields.FindField("Distance"))
+                If Not IsDBNull(pFeature.Value(pFeature.Fields.FindField("Distance"))) Then dTotalTime = dTotalTime + pFeature.Value(pFeature.Fields.FindField("Distance"))
                 pPColl.AddPoint(pPoint)
                 pRow = pCursor.NextRow
             End While

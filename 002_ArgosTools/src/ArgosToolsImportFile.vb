@@ -127,7 +127,6 @@ Public Class ArgosToolsImportFile
                 ' The extension is compared in upper case, so the case of the name never affects
                 ' which importer runs. Files with any other extension are skipped without a
                 ' message.
-                f = LCase(f)
                 Try
 
                     If UCase(System.IO.Path.GetExtension(f)) = ".DIA" Then

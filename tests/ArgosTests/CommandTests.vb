@@ -64,14 +64,15 @@ Public Class CommandTests
 
     <Fact>
     Public Sub ImportFile_AddsASelectedLayerPerPTT_AndReportsAFileOfUnknownFormat()
-        Dim data As String = NewFolder()
+        Dim data As String = Directory.CreateDirectory(Path.Combine(NewFolder(), "Field Data")).FullName
         Dim files = {"u_6008.dia", "telnet.txt", "2005-argos.csv", "broken.dia"}.Select(Function(n) """" & DataFile(n, data) & """")
         Settings(NewFolder(), -35)
         Dim app = NewApp()
         Dim answer As Action(Of Form) =
             Sub(f)
-                If f.Text = "Open" Then
-                    f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = String.Join(" ", files)
+                Dim names = f.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                If f.Text = "Open" AndAlso names IsNot Nothing Then
+                    names.Text = String.Join(" ", files)
                     Dialogs.Click(f, "Open")
                 ElseIf f.Text = "Year" Then
                     f.Controls.OfType(Of TextBox)().First().Text = "2005"
@@ -80,6 +81,8 @@ Public Class CommandTests
                     f.Close()
                 End If
             End Sub
+        ' Mono's file dialog falls back to the Desktop when its last folder is gone, and stops to ask when that is missing too.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Using dialogs As New Dialogs(answer, answer, answer)
             Run(New ArgosToolsImportFile, app)
             Assert.Equal(0, dialogs.Pending)

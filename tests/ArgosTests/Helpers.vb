@@ -88,7 +88,7 @@ Friend Module Fixtures
         Return New ShapefileWorkspaceFactory().OpenFromFile(If(folder, NewFolder()), 0)
     End Function
 
-    ''' <summary>A copy of a test data file in a folder whose path is lower case, as the import command reads it.</summary>
+    ''' <summary>A copy of a test data file in the given folder.</summary>
     Function DataFile(ByVal name As String, ByVal folder As String) As String
         Dim target As String = Path.Combine(folder, name)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name), target, True)

@@ -180,23 +180,20 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub BuildTrack_DrawsOnePolylineInDateOrderWithDistanceAsM()
-        Dim fc = Fixes("trk", (2, 0, "2005-06-25 03:00", "3"), (0, 0, "2005-06-25 01:00", "3"), (1, 0, "2005-06-25 02:00", "3"))
-        Dim r = Rows(fc)
-        Dim distances As Double() = {2, 5, 3}
-        For i As Integer = 0 To 2
-            SetValues(r(i), "Distance", distances(i))
-            r(i).Store()
-        Next
+    Public Sub BuildTrack_DrawsOnePolylineInDateOrderWithDistanceAsM_InBothWorkspaceKinds()
+        For Each ws As IFeatureWorkspace In {Workspace(), New AccessWorkspaceFactory().OpenFromFile(NewFolder() & ".mdb", 0)}
+            Dim fc = FixesIn(ws, "trk", (2, 0, "2005-06-25 03:00", "3"), (0, 0, "2005-06-25 01:00", "3"), (1, 0, "2005-06-25 02:00", "3"))
+            Filters.Calculate(fc, 0)
 
-        Dim trackClass = Track.BuildTrack(fc)
-        Assert.Equal("trk_track", CType(trackClass, IDataset).Name)
-        Assert.Equal(esriGeometryType.esriGeometryPolyline, trackClass.ShapeType)
-        Dim features = Rows(trackClass)
-        Assert.Single(features)
-        Dim line As IPointCollection = features(0).Shape
-        Dim points = Enumerable.Range(0, line.PointCount).Select(Function(i) (line.Point(i).X, line.Point(i).M)).ToArray()
-        Assert.Equal({(0.0, 0.0), (1.0, 5.0), (2.0, 8.0)}, points)
+            Dim trackClass = Track.BuildTrack(fc)
+            Assert.Equal("trk_track", CType(trackClass, IDataset).Name)
+            Assert.Equal(esriGeometryType.esriGeometryPolyline, trackClass.ShapeType)
+            Dim features = Rows(trackClass)
+            Assert.Single(features)
+            Dim line As IPointCollection = features(0).Shape
+            Dim points = Enumerable.Range(0, line.PointCount).Select(Function(i) (line.Point(i).X, Math.Round(line.Point(i).M))).ToArray()
+            Assert.Equal({(0.0, 0.0), (1.0, 111193.0), (2.0, 222386.0)}, points)
+        Next
     End Sub
 
     <Fact>
