@@ -74,7 +74,8 @@ Public Class Track
                 ' distances 5, 3, 2 give M values 0, 5, 8, so the last point's Distance, Null in a
                 ' personal geodatabase, is never used.
                 pPoint.M = dTotalTime
-                If Not IsDBNull(pFeature.Value(pFeature.Fields.FindField("Distance"))) Then dTotalTime = dTotalTime + pFeature.Value(pFeature.Fields.FindField("Distance"))
+                Dim vDistance As Object = pFeature.Value(pFeature.Fields.FindField("Distance"))
+                If Not IsDBNull(vDistance) Then dTotalTime = dTotalTime + vDistance
                 pPColl.AddPoint(pPoint)
                 pRow = pCursor.NextRow
             End While
