@@ -12,6 +12,8 @@ Public Class ArgosFeatureClass
     ''' tracking fields. CSVFileds = True leaves out the LQ, Nbmes to Altitude and S1 to S4 fields.
     ''' </summary>
     Public Shared Function CreateFeatureClass(ByVal pWorkspace As IFeatureWorkspace, ByVal fcName As String, Optional ByVal CSVFileds As Boolean = False) As IFeatureClass
+        ' CheckFCName works ByRef, so the layer is replaced and created under the cleaned name.
+        CheckFCName(fcName)
         Try
             ' If no layer has this name, the open fails and the empty Catch skips the delete.
             Dim tFC As IFeatureClass = pWorkspace.OpenFeatureClass(CStr(fcName))
@@ -36,10 +38,6 @@ Public Class ArgosFeatureClass
         Dim pFields As IFields
 
         pFields = CreateBasicFields(esriGeometryType.esriGeometryPoint, False, False, aSpatRef)
-
-        ' CheckFCName works ByRef, so the layer is created under the cleaned name. The delete
-        ' above used the name as passed in.
-        CheckFCName(fcName)
 
         CreateFeatureClass = pWorkspace.CreateFeatureClass(CStr(fcName), pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
         ' Fields are added after creation. AddField skips any name that already exists, so no

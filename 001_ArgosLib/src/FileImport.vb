@@ -447,41 +447,45 @@ Public Class FileImport
                                 End If
                             End If
 
-                            Dim vType As String = "none"
-                            vNS1 = "none"
-                            vNS2 = "none"
-                            vEW2 = "none"
-                            vEW1 = "none"
-                            Dim vPoint As New ESRI.ArcGIS.Geometry.Point
-                            ' The point uses the header position. The second solution is kept only
-                            ' in fields 9 and 10.
-                            vPoint.X = vSrcLon
-                            vPoint.Y = vSrcLat
+                            ' A record with an unknown second solution, or with no msgs line in a file
+                            ' that has them, is not stored.
+                            If CheckQualities = False Then
+                                Dim vType As String = "none"
+                                vNS1 = "none"
+                                vNS2 = "none"
+                                vEW2 = "none"
+                                vEW1 = "none"
+                                Dim vPoint As New ESRI.ArcGIS.Geometry.Point
+                                ' The point uses the header position. The second solution is kept only
+                                ' in fields 9 and 10.
+                                vPoint.X = vSrcLon
+                                vPoint.Y = vSrcLat
 
-                            pFeature = MyPointFeatureClass.CreateFeature
-                            pFeature.Shape = vPoint
-                            pFeature.Value(2) = vFileNumber
-                            pFeature.Value(3) = vDate
-                            pFeature.Value(4) = vARGOSTime
-                            pFeature.Value(5) = vOption
-                            pFeature.Value(6) = vLC
-                            pFeature.Value(7) = vSrcLat
-                            pFeature.Value(8) = vSrcLon
-                            pFeature.Value(9) = vLat2
-                            pFeature.Value(10) = vLon2
-                            pFeature.Value(11) = vARGOSAltcode
-                            pFeature.Value(12) = vType
-                            pFeature.Value(13) = vLat1
-                            pFeature.Value(14) = vNS1
-                            pFeature.Value(15) = vNS2
-                            pFeature.Value(16) = vEW2
-                            pFeature.Value(17) = vLon1
-                            pFeature.Value(18) = vEW1
-                            pFeature.Value(19) = vx1
-                            pFeature.Value(20) = vx2
-                            pFeature.Value(21) = vx3
-                            pFeature.Value(22) = vx4
-                            pFeature.Store()
+                                pFeature = MyPointFeatureClass.CreateFeature
+                                pFeature.Shape = vPoint
+                                pFeature.Value(2) = vFileNumber
+                                pFeature.Value(3) = vDate
+                                pFeature.Value(4) = vARGOSTime
+                                pFeature.Value(5) = vOption
+                                pFeature.Value(6) = vLC
+                                pFeature.Value(7) = vSrcLat
+                                pFeature.Value(8) = vSrcLon
+                                pFeature.Value(9) = vLat2
+                                pFeature.Value(10) = vLon2
+                                pFeature.Value(11) = vARGOSAltcode
+                                pFeature.Value(12) = vType
+                                pFeature.Value(13) = vLat1
+                                pFeature.Value(14) = vNS1
+                                pFeature.Value(15) = vNS2
+                                pFeature.Value(16) = vEW2
+                                pFeature.Value(17) = vLon1
+                                pFeature.Value(18) = vEW1
+                                pFeature.Value(19) = vx1
+                                pFeature.Value(20) = vx2
+                                pFeature.Value(21) = vx3
+                                pFeature.Value(22) = vx4
+                                pFeature.Store()
+                            End If
 
                         End If
                     End If
@@ -576,6 +580,7 @@ Public Class FileImport
         Next
         If vDelimiter = Nothing Then
             MsgBox("The file has not been properly delimited", MsgBoxStyle.Exclamation, Nothing)
+            objReaderVar.Close()
             Exit Sub
         End If
 
@@ -613,6 +618,7 @@ Public Class FileImport
             ' Slots 0 to 5 are required. If one is missing from the header, the import stops
             ' without creating a feature class or showing a message.
             If vColumnListID(nIdentity) = -1 And nIdentity < 6 Then
+                objReaderVar.Close()
                 Exit Sub
             End If
         Next
@@ -637,8 +643,8 @@ Public Class FileImport
         pWorkspaceEdit.StartEditOperation()
 
         vRecordType = objReaderVar.ReadLine()
-        ' Slot 8 is EW1. Hemisphere letters are applied only when that column exists; otherwise
-        ' the coordinates are taken as already signed.
+        ' Slot 8 is EW1. Hemisphere letters are applied only when that column exists, and each
+        ' only where its own column exists; otherwise the coordinates are taken as already signed.
         nIdentity = 8
         While Not vRecordType Is Nothing
             VRecordTypeArray = vRecordType.Split(New Char() {vDelimiter})
@@ -651,12 +657,12 @@ Public Class FileImport
                 vLatitude2 = VRecordTypeArray.GetValue(vColumnListID(5))
                 If Not vColumnListID(nIdentity) = -1 Then 'aanpassing van locatie nationality helpt problemen met de 0 vermijden
                     If VRecordTypeArray.GetValue(vColumnListID(8)) = "W" Then vLongitude2 = -vLongitude2
-                    If VRecordTypeArray.GetValue(vColumnListID(9)) = "S" Then vLatitude2 = -vLatitude2
+                    If Not vColumnListID(9) = -1 AndAlso VRecordTypeArray.GetValue(vColumnListID(9)) = "S" Then vLatitude2 = -vLatitude2
                     If Not vColumnListID(6) = -1 Then
                         vLongitude1 = VRecordTypeArray.GetValue(vColumnListID(6))
                         vLatitude1 = VRecordTypeArray.GetValue(vColumnListID(7))
-                        If VRecordTypeArray.GetValue(vColumnListID(10)) = "W" Then vLongitude1 = -vLongitude1
-                        If VRecordTypeArray.GetValue(vColumnListID(11)) = "S" Then vLatitude1 = -vLatitude1
+                        If Not vColumnListID(10) = -1 AndAlso VRecordTypeArray.GetValue(vColumnListID(10)) = "W" Then vLongitude1 = -vLongitude1
+                        If Not vColumnListID(11) = -1 AndAlso VRecordTypeArray.GetValue(vColumnListID(11)) = "S" Then vLatitude1 = -vLatitude1
                     End If
                 End If
                 vPoint.PutCoords(vLongitude2, vLatitude2)

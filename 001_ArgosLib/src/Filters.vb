@@ -145,9 +145,17 @@ Public Class Filters
                 pFeature1.Store()
             End If
             pFeature2 = pFeatureCursor1.NextFeature
-            ' The last fix leaves here after its GMT fields are stored, so this run writes no
-            ' Distance, HoursDif, Speed, Azimuth or Angle to it.
-            If pFeature2 Is Nothing Then Exit While
+            ' The last fix has no next one. Its Distance, HoursDif, Speed, Azimuth and Angle are
+            ' cleared, so none is left from a layer it was copied from, and the loop ends.
+            If pFeature2 Is Nothing Then
+                pFeature1.Value(DeltaIndex) = DBNull.Value
+                pFeature1.Value(HoursDifIndex) = DBNull.Value
+                pFeature1.Value(SpeedIndex) = DBNull.Value
+                pFeature1.Value(AzimuthIndex) = DBNull.Value
+                pFeature1.Value(AngleFieldIndex) = DBNull.Value
+                pFeature1.Store()
+                Exit While
+            End If
             pPoint2 = pFeature2.ShapeCopy
             SysDate2 = pFeature2.Value(DateIndex)
             strSysTime2 = Trim(CStr(pFeature2.Value(TimeIndex)))
@@ -177,7 +185,9 @@ Public Class Filters
                 ' pass, so each Angle is the turn at that fix and the first row gets 0.
                 ThreePointAngle = GetAngle(pPoint1, pPoint, pPoint2)
             Else
-                CalculateLastAngle = False
+                ' pFeature2 is the last fix, which has no turn; the turn at pFeature1 still waits
+                ' in LastAngle and is written below.
+                ThreePointAngle = 0.0#
             End If
             pFeature1.Value(DeltaIndex) = Seg
             pFeature1.Value(HoursDifIndex) = DifHours
@@ -259,13 +269,13 @@ Public Class Filters
             Modificar = False
             pSet = New SetClass
             While Not pFeature1 Is Nothing
+                ' pFeatureCursor1 advances with every fix, so pFeature2 is always the row after
+                ' pFeature1, whether or not pFeature1 has an alternative.
+                pFeature2 = pFeatureCursor1.NextFeature
                 If Not IsDBNull(pFeature1.Value(Long2Index)) And Not IsDBNull(pFeature1.Value(Lat2Index)) Then
                     pLatLon2 = pFeature1.ShapeCopy
                     Long2 = pFeature1.Value(Long2Index)
                     Lat2 = pFeature1.Value(Lat2Index)
-                    ' pFeatureCursor1 only advances for fixes that have an alternative, so
-                    ' pFeature2 is the row after pFeature1 only while every earlier row had one.
-                    pFeature2 = pFeatureCursor1.NextFeature
                     If pFeature2 Is Nothing Then Exit While
                     pGeometry2 = pFeature2.ShapeCopy
                     Seg1 = CircleDistance(pLatLon2.X, pLatLon2.Y, pGeometry2.X, pGeometry2.Y)
@@ -321,7 +331,7 @@ Public Class Filters
         Dim pWorkspaceEdit As IWorkspaceEdit
         pDataset = pFeatureClass
         pWorkspaceEdit = pDataset.Workspace
-        ' Every selected fix gets its alternative as the shape, with no distance test, and
+        ' Every selected fix with an alternative gets it as the shape, with no distance test, and
         ' Long1/Lat1 trade values with Long2/Lat2. This method always opens and saves its own edit
         ' session.
         pSelectionSet.Search(Nothing, False, pFeatureCursor)
@@ -329,16 +339,19 @@ Public Class Filters
         pWorkspaceEdit.StartEditing(False)    'NoUndoRedo
         pWorkspaceEdit.StartEditOperation()
         While Not pFeature Is Nothing
-            ptGeometry = New PointClass
-            X = pFeature.Value(pFeatureClass.FindField("Long2"))
-            Y = pFeature.Value(pFeatureClass.FindField("Lat2"))
-            ptGeometry.PutCoords(X, Y)
-            pFeature.Value(pFeatureClass.FindField("Long2")) = pFeature.Value(pFeatureClass.FindField("Long1"))
-            pFeature.Value(pFeatureClass.FindField("Lat2")) = pFeature.Value(pFeatureClass.FindField("Lat1"))
-            pFeature.Value(pFeatureClass.FindField("Long1")) = X
-            pFeature.Value(pFeatureClass.FindField("Lat1")) = Y
-            pFeature.Shape = ptGeometry
-            pFeature.Store()
+            ' A fix without an alternative is left as it is, as CheckAlternatives leaves it.
+            If Not IsDBNull(pFeature.Value(pFeatureClass.FindField("Long2"))) And Not IsDBNull(pFeature.Value(pFeatureClass.FindField("Lat2"))) Then
+                ptGeometry = New PointClass
+                X = pFeature.Value(pFeatureClass.FindField("Long2"))
+                Y = pFeature.Value(pFeatureClass.FindField("Lat2"))
+                ptGeometry.PutCoords(X, Y)
+                pFeature.Value(pFeatureClass.FindField("Long2")) = pFeature.Value(pFeatureClass.FindField("Long1"))
+                pFeature.Value(pFeatureClass.FindField("Lat2")) = pFeature.Value(pFeatureClass.FindField("Lat1"))
+                pFeature.Value(pFeatureClass.FindField("Long1")) = X
+                pFeature.Value(pFeatureClass.FindField("Lat1")) = Y
+                pFeature.Shape = ptGeometry
+                pFeature.Store()
+            End If
             pFeature = pFeatureCursor.NextFeature
         End While
         pWorkspaceEdit.StopEditOperation()
@@ -452,8 +465,9 @@ Public Class Filters
         DeltaIndex = pFeatureClass.FindField("Distance")
         SpeedIndex = pFeatureClass.FindField("Speed")
         AngleIndex = pFeatureClass.FindField("Angle")
-        ' pFeature1 is fix i and pFeature2 fix i+1. Only i+1 is ever added and the selection
-        ' starts empty, so the first fix is never exported.
+        ' pFeature1 is fix i and pFeature2 fix i+1, and i+1 is added when it passes. The first
+        ' fix has no leg into it to judge, so it is kept.
+        pSelectionSet.Add(pFeature1.OID)
         While Not pFeature2 Is Nothing
             pFeature2 = pFeatureCursor1.NextFeature
             If pFeature2 Is Nothing Then

@@ -240,15 +240,13 @@ Public Class Reports
             outRow = outTable.CreateRow
             day = CDate(enumStats.Current)
 
-            Select Case pDS.Workspace.WorkspaceFactory.WorkspaceType
-                Case esriWorkspaceType.esriFileSystemWorkspace
-                    ' Date literal syntax depends on the workspace type. Shapefiles use date
-                    ' 'yyyy-MM-dd'. Local databases use #MM-dd-yyyy HH:mm:ss#.
-                    pQueryFilter.WhereClause = "GMTDate=date '" & Format(day, "yyyy-MM-dd") & "'"
-                Case esriWorkspaceType.esriLocalDatabaseWorkspace
-                    pQueryFilter.WhereClause = "GMTDate=#" & Format(day, "MM-dd-yyyy HH:mm:ss") & "#"
-                Case esriWorkspaceType.esriRemoteDatabaseWorkspace
-            End Select
+            ' Date literal syntax depends on the workspace. A personal geodatabase (.mdb) uses
+            ' #MM-dd-yyyy HH:mm:ss#. Shapefiles and file and remote geodatabases use date 'yyyy-MM-dd'.
+            If pDS.Workspace.WorkspaceFactory.WorkspaceType = esriWorkspaceType.esriLocalDatabaseWorkspace And pDS.Workspace.PathName.IndexOf(".mdb") > 0 Then
+                pQueryFilter.WhereClause = "GMTDate=#" & Format(day, "MM-dd-yyyy HH:mm:ss") & "#"
+            Else
+                pQueryFilter.WhereClause = "GMTDate=date '" & Format(day, "yyyy-MM-dd") & "'"
+            End If
             ' A new cursor and statistics object are needed for each day, because each cursor can
             ' be read only once.
             pCursor = pFeatureClass.Search(pQueryFilter, False)

@@ -83,6 +83,7 @@ Public Class ArgosToolsAbout
         ' The box is modal, so ArcMap waits until it is closed.
         Dim frm As New AboutForm
         frm.ShowDialog()
+        frm.Dispose()
 
     End Sub
 

@@ -93,6 +93,7 @@ Public Class ArgosToolsDASFilter
             ' Double. A cancelled dialog runs nothing.
             DrawFilteredData(enumFilterType.DASFilter, m_pApp, "", Convert.ToDouble(frm.MS.Value), Convert.ToDouble(frm.SC.Value), Convert.ToDouble(frm.MD.Value))
         End If
+        frm.Dispose()
     End Sub
 
     Public ReadOnly Property HelpContextID() As Integer Implements ESRI.ArcGIS.SystemUI.ICommand.HelpContextID

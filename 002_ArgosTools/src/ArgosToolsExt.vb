@@ -49,9 +49,10 @@ Public Class ArgosToolsExt
         End Get
     End Property
 
-    '''<summary>Called when the extension is shut down.</summary>
+    '''<summary>Called when the extension is shut down. The application belongs to its host, so
+    '''only the reference to it is let go.</summary>
     Public Sub Shutdown() Implements ESRI.ArcGIS.esriSystem.IExtension.Shutdown
-        CObj(m_pApp).Dispose()
+        m_pApp = Nothing
     End Sub
 
     '''<summary>Called when the extension is started.  The Application object is passed to the

@@ -77,6 +77,8 @@ Public Class ArgosToolsForceAC
             ' geometry. The layer and field checks happen only in OnClick.
             Dim m_pDoc As IMxDocument = CType(m_pApp.Document, IMxDocument)
             Dim enumFeat As IEnumFeature = CType(m_pDoc.FocusMap.FeatureSelection, IEnumFeature)
+            ' The map's selection enumerator may have been read by an earlier poll, so it is rewound.
+            enumFeat.Reset()
             Dim pFeatureLayer As IFeature = enumFeat.Next
             ' And does not short-circuit, so IsDemo and DateIsExpired are both always called.
             Return Not (IsDemo() And DateIsExpired()) And Not (pFeatureLayer Is Nothing)

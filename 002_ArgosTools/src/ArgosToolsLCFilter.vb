@@ -90,6 +90,7 @@ Public Class ArgosToolsLCFilter
             ' where the other filters pass MS, SC and MD. A cancelled dialog runs nothing.
             DrawFilteredData(enumFilterType.LCFilter, m_pApp, frm.SourtoutList, 60, 10, 500I)
         End If
+        frm.Dispose()
     End Sub
 
     Public ReadOnly Property HelpContextID() As Integer Implements ESRI.ArcGIS.SystemUI.ICommand.HelpContextID

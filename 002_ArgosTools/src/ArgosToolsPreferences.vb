@@ -83,6 +83,7 @@ Public Class ArgosToolsPreferences
         If frm.ShowDialog = DialogResult.OK Then
 
         End If
+        frm.Dispose()
     End Sub
 
     Public ReadOnly Property HelpContextID() As Integer Implements ESRI.ArcGIS.SystemUI.ICommand.HelpContextID

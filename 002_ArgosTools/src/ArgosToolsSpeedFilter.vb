@@ -91,6 +91,7 @@ Public Class ArgosToolsSpeedFilter
             ' dialog runs nothing.
             DrawFilteredData(enumFilterType.SpeedFilter, m_pApp, "", Convert.ToDouble(frm.MS.Value), 10, 500)
         End If
+        frm.Dispose()
     End Sub
 
     Public ReadOnly Property HelpContextID() As Integer Implements ESRI.ArcGIS.SystemUI.ICommand.HelpContextID

@@ -34,7 +34,7 @@ Public Class FilterForm
         Dim rk As RegistryKey = Registry.LocalMachine.OpenSubKey(RegRoot, True)
         ' With no stored settings, the list stays empty until a class is committed.
         If rk Is Nothing Then
-            Registry.LocalMachine.CreateSubKey(RegRoot)
+            Registry.LocalMachine.CreateSubKey(RegRoot).Close()
         Else
             LCClassList.Text = rk.GetValue("LC", "Z")
             MS.Value = rk.GetValue("MS", 60)
@@ -44,6 +44,7 @@ Public Class FilterForm
             ' Setting Text in code raises no SelectionChangeCommitted, so the list is rebuilt
             ' here.
             CreateSortoutList()
+            rk.Close()
         End If
     End Sub
 
@@ -78,6 +79,7 @@ Public Class FilterForm
         rk.SetValue("SC", Me.SC.Value)
         rk.SetValue("MD", Me.MD.Value)
         rk.SetValue("RemoveLayers", Me.RemoveLayerFlag.Checked)
+        rk.Close()
     End Sub
 
 End Class

@@ -58,6 +58,7 @@ Partial Public Class PreferencesForm
         ' The offset is stored as an integer in tenths of an hour. For example, 55 reads back as
         ' 5.5.
         GMTOffset.Value = CDec(CInt(MyKey.GetValue("GMTOffset", 0)) / 10)
+        MyKey.Close()
     End Sub
 
   
@@ -79,5 +80,6 @@ Partial Public Class PreferencesForm
         ' The increment is 0.5 with one decimal place, so the value times 10 is whole. For
         ' example, -3.5 is stored as -35.
         MyKey.SetValue("GMTOffset", CInt(GMTOffset.Value * 10))
+        MyKey.Close()
     End Sub
 End Class

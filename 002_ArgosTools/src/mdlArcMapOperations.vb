@@ -169,7 +169,7 @@ Module mdlArcMapOperations
 
                     'Create direction arrows
                     If Filter = enumFilterType.BuildTrack Then
-                        Dim i As Short
+                        Dim i As Integer
                         Dim pGeoFLayer As IGeoFeatureLayer = pFLayer
                         Dim pUSVR As ISimpleRenderer = New SimpleRenderer
                         Dim pCLSym As ICartographicLineSymbol = New CartographicLineSymbol
@@ -194,11 +194,12 @@ Module mdlArcMapOperations
 
                     pMap.AddLayer(pFLayer)
                     pContentsTOC.AddToSelectedItems(pFLayer)
-                End If
-            End If
 
-            If Filter <> enumFilterType.BuildTrack AndAlso Not pReg Is Nothing AndAlso pReg.GetValue("RemoveLayers", False) Then
-                pMap.DeleteLayer(CType(v, IFeatureLayer))
+                    ' The initial layer is removed only once its filtered layer has been added.
+                    If Filter <> enumFilterType.BuildTrack AndAlso Not pReg Is Nothing AndAlso pReg.GetValue("RemoveLayers", False) Then
+                        pMap.DeleteLayer(CType(v, IFeatureLayer))
+                    End If
+                End If
             End If
             v = pSet.Next
         End While
@@ -229,6 +230,8 @@ Module mdlArcMapOperations
                 Return False
             End If
         End Try
+        ' With nothing selected in the table of contents, SelectedItem is Nothing.
+        If pSet Is Nothing Then Return False
         pSet.Reset()
         v = pSet.Next
         While (Not v Is Nothing)

@@ -21,10 +21,6 @@ Namespace ESRI.ArcGIS.Framework
                 Return m_doc
             End Get
         End Property
-
-        Public Sub Dispose()
-            m_doc = Nothing
-        End Sub
     End Class
 
     Public Enum esriProgressAnimationTypes
@@ -283,6 +279,7 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IEnumFeature
         Function [Next]() As IFeature
+        Sub Reset()
     End Interface
 
     Public Interface IActiveView
@@ -374,15 +371,22 @@ Namespace ESRI.ArcGIS.Carto
 
         Private Class EnumFeature
             Implements IEnumFeature
-            Private ReadOnly m_features As Queue(Of IFeature)
+            Private ReadOnly m_features As List(Of IFeature)
+            Private m_pos As Integer
 
             Public Sub New(ByVal features As List(Of IFeature))
-                m_features = New Queue(Of IFeature)(features)
+                m_features = features
             End Sub
 
             Public Function [Next]() As IFeature Implements IEnumFeature.Next
-                Return If(m_features.Count = 0, Nothing, m_features.Dequeue())
+                If m_pos >= m_features.Count Then Return Nothing
+                m_pos += 1
+                Return m_features(m_pos - 1)
             End Function
+
+            Public Sub Reset() Implements IEnumFeature.Reset
+                m_pos = 0
+            End Sub
         End Class
     End Class
 

@@ -13,11 +13,11 @@ Imports Microsoft.Win32
 Public Class CommandTests
 
     ''' <summary>The settings Preferences and the filter form keep.</summary>
-    Private Shared Sub Settings(ByVal folder As String, ByVal gmtOffsetTenths As Integer)
+    Private Shared Sub Settings(ByVal folder As String, ByVal gmtOffsetTenths As Integer, Optional ByVal removeLayers As Boolean = False)
         Using key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\\DrasaTec\\ArgosTools")
             key.SetValue("WorkingCatalog", folder)
             key.SetValue("GMTOffset", gmtOffsetTenths)
-            key.SetValue("RemoveLayers", False)
+            key.SetValue("RemoveLayers", removeLayers)
         End Using
     End Sub
 
@@ -100,7 +100,13 @@ Public Class CommandTests
 
     <Fact>
     Public Sub CalculateDSA_RecalculatesTheSelectedLayersWithThePreferredOffset()
-        Settings(NewFolder(), 20)
+        ' With nothing selected in the table of contents the command is disabled.
+        Dim idle As New ArgosToolsCalculateDSA
+        idle.OnCreate(NewApp())
+        Assert.False(idle.Enabled)
+
+        ' Recalculated layers stay in the map even when the initial layers are to be removed.
+        Settings(NewFolder(), 20, True)
         Dim first = Track("first"), second = Track("second")
         Dim app = NewApp(first, second)
         Using dialogs As New Dialogs(Sub(f) f.Close())
@@ -130,18 +136,30 @@ Public Class CommandTests
         Assert.InRange(CDbl(Value(r(0), "Distance")), 175800.0, 175900.0)
     End Sub
 
+    ''' <summary>A layer that holds no features, as a group layer.</summary>
+    Private Class GroupLayer
+        Implements ILayer
+        Public Property Name As String = "group" Implements ILayer.Name
+        Public ReadOnly Property Valid As Boolean = True Implements ILayer.Valid
+    End Class
+
     <Fact>
     Public Sub LCFilter_AddsTheFilteredLayer_AndRemovesTheInitialOneWhenAsked()
         Settings(NewFolder(), 0)
-        Dim app = NewApp(Track("lcf"))
+        ' A layer with no fix of the chosen classes gets no filtered layer and stays, as does a group layer.
+        Dim app = NewApp(Track("lcf"), Fixes("none", (0, 0, "2005-06-25 00:00", "1"), (1, 0, "2005-06-25 01:00", "0")))
+        Dim doc As IMxDocument = app.Document
+        Dim group As New GroupLayer
+        doc.FocusMap.AddLayer(group)
+        doc.CurrentContentsView.AddToSelectedItems(group)
         Using dialogs As New Dialogs(Filter(5, 60, 10, 500, True))
             Run(New ArgosToolsLCFilter, app)
             Assert.Equal(0, dialogs.Pending)
         End Using
-        Dim layer = Assert.Single(Layers(app))
-        Assert.Equal("lcf_LC2", layer.Name)
+        Assert.Equal({"lcf_LC2", "group", "none"}, Enumerable.Range(0, doc.FocusMap.LayerCount).Select(Function(i) doc.FocusMap.Layer(i).Name))
+        Dim layer As IFeatureLayer = doc.FocusMap.Layer(0)
         Assert.Equal({"3", "2", "3", "3"}, Rows(layer.FeatureClass).Select(Function(f) CStr(Value(f, "LC"))))
-        Assert.Same(layer, CType(app.Document, IMxDocument).CurrentContentsView.SelectedItem)
+        Assert.Same(layer, doc.CurrentContentsView.SelectedItem)
     End Sub
 
     <Fact>
@@ -281,7 +299,8 @@ Public Class CommandTests
                       "Filter: Distance-Azimuth-Speed-", "|", "Report: LC stats-", "Report: Day distance stats-", "|", "Build Track-",
                       "Preferences...-", "About+"}, items)
         menu.HideDropDown()
+        ' Shutdown lets go of the application and leaves it to its host.
         window.Close()
-        Assert.Null(app.Document)
+        Assert.NotNull(app.Document)
     End Sub
 End Class

@@ -38,6 +38,7 @@ Public Class LibraryTests
         FileImport.ImportTELNET(classes, DataFile("telnet.txt", folder), folder, "2005")
 
         Assert.Equal({"telnet_PTT12345", "telnet_PTT67890"}, Names(classes))
+        ' The third record of PTT 12345 has no second solution and is left out.
         Dim ptt12345 = Rows(classes(1))
         Assert.Equal(2, ptt12345.Count)
         Assert.Equal(#6/25/2005#, Value(ptt12345(0), "ArgosDate"))
@@ -54,6 +55,8 @@ Public Class LibraryTests
     Public Sub ImportCSV_KeepsEachCoordinateInItsField()
         Dim folder As String = NewFolder()
         Dim classes As New Collection
+        ' A layer already under the cleaned name is replaced.
+        FixesIn(Workspace(folder), "argos2005_argos")
         FileImport.ImportCSV(classes, DataFile("2005-argos.csv", folder), folder)
 
         ' A name starting with a digit gets "argos" in front and punctuation becomes "_".
@@ -67,6 +70,15 @@ Public Class LibraryTests
         Assert.Equal(45.0, Value(first, "Lat1"))
         Assert.Equal(12.0, Value(first, "Long1"))
         Assert.Equal(44.0, Value(first, "Lat2"))
+        Assert.Equal(13.0, Value(first, "Long2"))
+
+        ' Hemisphere columns sign the first solution; the second has none here.
+        Dim signed As String = IO.Path.Combine(folder, "signed.csv")
+        IO.File.WriteAllText(signed, "PTT,DATE,TIME,LC,LAT1,NS1,LONG1,EW1,LAT2,LONG2" & vbLf & "12345,25/06/2005,02:00:00,3,45.000,N,12.000,W,44.000,13.000" & vbLf)
+        classes = New Collection
+        FileImport.ImportCSV(classes, signed, folder)
+        first = Rows(classes(1))(0)
+        Assert.Equal((-12.0, 45.0), Shape(first))
         Assert.Equal(13.0, Value(first, "Long2"))
     End Sub
 
@@ -93,6 +105,7 @@ Public Class LibraryTests
         Assert.Equal(0.0, Value(r(0), "Angle"))
         Assert.Equal(0.0, CDbl(Value(r(1), "Azimuth")), 6)
         Assert.Equal(90.0, CDbl(Value(r(1), "Angle")), 6)
+        Assert.Equal(180.0, CDbl(Value(r(2), "Angle")), 6)
         ' -3.5 hours takes 02:00 back into the day before.
         Assert.Equal(#6/24/2005#, Value(r(0), "GMTDate"))
         Assert.Equal("22:30:00", Value(r(0), "GMTTime"))
@@ -126,6 +139,18 @@ Public Class LibraryTests
         Assert.Equal(20.0, Value(r(1), "Long1"))
         Assert.Equal(5.1, Value(r(1), "Long2"))
         Assert.Equal((5.0, 0.0), Shape(r(0)))
+
+        ' In a personal geodatabase a fix may have no alternative: the others are still checked, and it is not forced.
+        Dim gdb = FixesIn(New AccessWorkspaceFactory().OpenFromFile(NewFolder() & ".mdb", 0), "altnull", (0, 0, "2005-06-25 01:00", "3"), (1, 0, "2005-06-25 02:00", "3"), (2, 0, "2005-06-25 03:00", "3"))
+        r = Rows(gdb)
+        SetValues(r(0), "Long2", DBNull.Value, "Lat2", DBNull.Value)
+        r(0).Store()
+        Filters.CheckAlternatives(gdb)
+        Assert.Equal({(0.0, 0.0), (1.0, 0.0), (2.0, 0.0)}, Rows(gdb).Select(AddressOf Shape))
+        selection = gdb.Select(Nothing, esriSelectionType.esriSelectionTypeIDSet, esriSelectionOption.esriSelectionOptionEmpty, Nothing)
+        selection.Add(r(0).OID)
+        Filters.ForceAC(selection, gdb)
+        Assert.Equal((0.0, 0.0), Shape(Rows(gdb)(0)))
     End Sub
 
     <Fact>
@@ -147,13 +172,13 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub DASFilter_DropsASpikeAndTheFirstFix()
+    Public Sub DASFilter_DropsASpike()
         Dim fc = Fixes("das", (0, 0, "2005-06-25 00:00", "3"), (2, 0, "2005-06-25 01:00", "3"), (0.1, 0, "2005-06-25 02:00", "3"),
                        (0.1, 0.1, "2005-06-25 03:00", "3"), (0.2, 0.1, "2005-06-25 04:00", "3"))
         Filters.Calculate(fc, 0)
         Dim result = Filters.DASFilter(fc, 300, 1, 20000)
         Assert.Equal("das_MS300_SC1_MD20", CType(result, IDataset).Name)
-        Assert.Equal({(0.1, 0.0), (0.1, 0.1), (0.2, 0.1)}, Rows(result).Select(AddressOf Shape))
+        Assert.Equal({(0.0, 0.0), (0.1, 0.0), (0.1, 0.1), (0.2, 0.1)}, Rows(result).Select(AddressOf Shape))
     End Sub
 
     <Fact>
