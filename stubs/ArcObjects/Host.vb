@@ -339,7 +339,7 @@ Namespace ESRI.ArcGIS.Carto
         ''' <summary>An IEnumFeature over the features selected in every layer.</summary>
         Public ReadOnly Property FeatureSelection() As Object Implements IMap.FeatureSelection
             Get
-                Dim features As New List(Of IFeature)
+                Dim features As New EnumFeature
                 For Each l In m_layers.OfType(Of IFeatureSelection)()
                     Dim rows As ICursor = Nothing
                     l.SelectionSet.Search(Nothing, False, rows)
@@ -349,7 +349,7 @@ Namespace ESRI.ArcGIS.Carto
                         f = rows.NextRow
                     End While
                 Next
-                Return New EnumFeature(features)
+                Return features
             End Get
         End Property
 
@@ -369,23 +369,17 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
+        ''' <summary>A set of features, read in order as an IEnumFeature.</summary>
         Private Class EnumFeature
+            Inherits [Set]
             Implements IEnumFeature
-            Private ReadOnly m_features As List(Of IFeature)
-            Private m_pos As Integer
 
-            Public Sub New(ByVal features As List(Of IFeature))
-                m_features = features
-            End Sub
-
-            Public Function [Next]() As IFeature Implements IEnumFeature.Next
-                If m_pos >= m_features.Count Then Return Nothing
-                m_pos += 1
-                Return m_features(m_pos - 1)
+            Private Function NextFeature() As IFeature Implements IEnumFeature.Next
+                Return CType([Next](), IFeature)
             End Function
 
-            Public Sub Reset() Implements IEnumFeature.Reset
-                m_pos = 0
+            Private Sub ResetFeatures() Implements IEnumFeature.Reset
+                Reset()
             End Sub
         End Class
     End Class
