@@ -43,6 +43,7 @@ Module mdlArcMapOperations
         If Not IO.File.Exists(WorkingCatalog) AndAlso Not IO.Directory.Exists(WorkingCatalog) Then
             MkDir(WorkingCatalog)
         End If
+        pREgKey.Close()
         Return WorkingCatalog
     End Function
 
@@ -53,7 +54,9 @@ Module mdlArcMapOperations
             pREgKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(AppROOT)
         End If
         'Defining and adjusting GMTOffset
-        Return CInt(pREgKey.GetValue("GMTOffset", 0)) / 10.0
+        Dim GMTOffset As Double = CInt(pREgKey.GetValue("GMTOffset", 0)) / 10.0
+        pREgKey.Close()
+        Return GMTOffset
     End Function
 
     Public Sub OpenReportTable(ByVal Report As enumReport, ByVal pApp As IApplication)
@@ -203,6 +206,7 @@ Module mdlArcMapOperations
             End If
             v = pSet.Next
         End While
+        If Not pReg Is Nothing Then pReg.Close()
 
         pMxDoc.ActiveView.Refresh()
         If Filter = enumFilterType.ReCalculate Then
