@@ -9,9 +9,9 @@ Public Class ArgosFeatureClass
 
     ''' <summary>
     ''' Replaces any layer already named fcName and returns a new WGS84 point layer with the
-    ''' tracking fields. CSVFileds = True leaves out the LQ, Nbmes to Altitude and S1 to S4 fields.
+    ''' tracking fields. CSVFields = True leaves out the LQ, Nbmes to Altitude and S1 to S4 fields.
     ''' </summary>
-    Public Shared Function CreateFeatureClass(ByVal pWorkspace As IFeatureWorkspace, ByVal fcName As String, Optional ByVal CSVFileds As Boolean = False) As IFeatureClass
+    Public Shared Function CreateFeatureClass(ByVal pWorkspace As IFeatureWorkspace, ByVal fcName As String, Optional ByVal CSVFields As Boolean = False) As IFeatureClass
         ' CheckFCName works ByRef, so the layer is replaced and created under the cleaned name.
         CheckFCName(fcName)
         Try
@@ -46,14 +46,14 @@ Public Class ArgosFeatureClass
         AddField(CreateFeatureClass, "ArgosDate", "Date", True, esriFieldType.esriFieldTypeDate, 10)
         AddField(CreateFeatureClass, "ArgosTime", "Time", True, esriFieldType.esriFieldTypeString, 9)
         AddField(CreateFeatureClass, "LC", "LC", True, esriFieldType.esriFieldTypeString, 2)
-        If CSVFileds = False Then
+        If CSVFields = False Then
             AddField(CreateFeatureClass, "LQ", "LQ", True, esriFieldType.esriFieldTypeString, 10)
         End If
         AddField(CreateFeatureClass, "Lat1", "Lat1", True, esriFieldType.esriFieldTypeDouble, 8)
         AddField(CreateFeatureClass, "Long1", "Long1", True, esriFieldType.esriFieldTypeDouble, 8)
         AddField(CreateFeatureClass, "Lat2", "Lat2", True, esriFieldType.esriFieldTypeDouble, 8)
         AddField(CreateFeatureClass, "Long2", "Long2", True, esriFieldType.esriFieldTypeDouble, 8)
-        If CSVFileds = False Then
+        If CSVFields = False Then
             AddField(CreateFeatureClass, "Nbmes", "Nbmes", True, esriFieldType.esriFieldTypeString, 10)
             AddField(CreateFeatureClass, "Nbmes120", "Nbmes120", True, esriFieldType.esriFieldTypeString, 10)
             AddField(CreateFeatureClass, "BestLevel", "BestLevel", True, esriFieldType.esriFieldTypeString, 10)
@@ -125,12 +125,11 @@ Public Class ArgosFeatureClass
         Dim pGeometryDef As IGeometryDefEdit = New GeometryDef
         If dGridSize <= 0 Then
             If pSpaRef.HasXYPrecision Then
-                Dim ysize As Double, xsize As Double, ymin As Double, xmin As Double
-                ' GetDomain returns xmin, xmax, ymin, ymax, so the second and fourth values are
-                ' the maxima. With the -360 to 360 domain, the area is 720 * 720 = 518400 and the
-                ' grid size is Sqrt(5184) = 72.
-                pSpaRef.GetDomain(xmin, xsize, ymin, ysize)
-                Dim area As Double = (xsize - xmin) * (ysize - ymin)
+                Dim ymax As Double, xmax As Double, ymin As Double, xmin As Double
+                ' With the -360 to 360 domain, the area is 720 * 720 = 518400 and the grid size is
+                ' Sqrt(5184) = 72.
+                pSpaRef.GetDomain(xmin, xmax, ymin, ymax)
+                Dim area As Double = (xmax - xmin) * (ymax - ymin)
                 dGridSize = Math.Sqrt(area / 100)
             Else
 
@@ -175,7 +174,7 @@ EH:
     ''' Returns without change if sFieldName already exists. Precision and scale are set only when
     ''' greater than 0.
     ''' </summary>
-    Public Shared Sub AddField(ByRef pFeatureCls As IFeatureClass, ByVal sFieldName As String, ByVal aAlisName As String, ByVal isN As Boolean, ByVal fieldType As esriFieldType, ByVal fieldLength As Integer, Optional ByVal fieldPrecision As Integer = 0, Optional ByVal fieldScale As Integer = 0)
+    Public Shared Sub AddField(ByRef pFeatureCls As IFeatureClass, ByVal sFieldName As String, ByVal aAliasName As String, ByVal isN As Boolean, ByVal fieldType As esriFieldType, ByVal fieldLength As Integer, Optional ByVal fieldPrecision As Integer = 0, Optional ByVal fieldScale As Integer = 0)
         If pFeatureCls.Fields.FindField(sFieldName) <> -1 Then Exit Sub
 
         Dim pNewField As IField
@@ -186,7 +185,7 @@ EH:
             .IsNullable = isN
             .Type = fieldType
             .Length = fieldLength
-            .AliasName = aAlisName
+            .AliasName = aAliasName
             If fieldPrecision > 0 Then .Precision = fieldPrecision
             If fieldScale > 0 Then .Scale = fieldScale
 

@@ -555,7 +555,7 @@ Public Class FileImport
         Dim vLatitude2Arr() As String
 
         Dim varray As Object()
-        Dim vMessage As String
+        Dim vColumnName As String
 
         Dim MyPointFeatureClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
 
@@ -609,9 +609,9 @@ Public Class FileImport
         ReDim vColumnListID(11)
         For nIdentity = 0 To 11
             vColumnListID(nIdentity) = -1
-            For Each vMessage In varray(nIdentity)
-                If Array.IndexOf(VRecordTypeArray, vMessage) <> -1 Then
-                    vColumnListID(nIdentity) = Array.IndexOf(VRecordTypeArray, vMessage)
+            For Each vColumnName In varray(nIdentity)
+                If Array.IndexOf(VRecordTypeArray, vColumnName) <> -1 Then
+                    vColumnListID(nIdentity) = Array.IndexOf(VRecordTypeArray, vColumnName)
                     Exit For
                 End If
             Next
@@ -831,9 +831,9 @@ Public Class FileImport
     ''' comes before the month: 03/04 is the 3rd of April. Text that does not parse throws.
     ''' </summary>
     Private Shared Function CorrectDate(ByVal oldDate As String) As DateTime
-        Dim mixture As DateTimeFormatInfo = New CultureInfo("en-GB", False).DateTimeFormat
+        Dim dateFormatInfo As DateTimeFormatInfo = New CultureInfo("en-GB", False).DateTimeFormat
         Dim newDate As DateTime = New DateTime
-        newDate = DateTime.Parse(oldDate, mixture)
+        newDate = DateTime.Parse(oldDate, dateFormatInfo)
         Return newDate
     End Function
 

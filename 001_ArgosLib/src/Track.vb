@@ -64,7 +64,7 @@ Public Class Track
 
             Dim pRow As IRow
             pRow = pCursor.NextRow
-            Dim dTotalTime As Double = 0
+            Dim dTotalDistance As Double = 0
             Dim pFeature As IFeature
             Dim pPoint As IPoint
             While Not pRow Is Nothing
@@ -73,9 +73,9 @@ Public Class Track
                 ' M takes the distance before this point's own Distance is added. For example,
                 ' distances 5, 3, 2 give M values 0, 5, 8, so the last point's Distance, Null in a
                 ' personal geodatabase, is never used.
-                pPoint.M = dTotalTime
+                pPoint.M = dTotalDistance
                 Dim vDistance As Object = pFeature.Value(pFeature.Fields.FindField("Distance"))
-                If Not IsDBNull(vDistance) Then dTotalTime = dTotalTime + vDistance
+                If Not IsDBNull(vDistance) Then dTotalDistance = dTotalDistance + vDistance
                 pPColl.AddPoint(pPoint)
                 pRow = pCursor.NextRow
             End While

@@ -79,9 +79,9 @@ Public Class ArgosToolsForceAC
             Dim enumFeat As IEnumFeature = CType(m_pDoc.FocusMap.FeatureSelection, IEnumFeature)
             ' The map's selection enumerator may have been read by an earlier poll, so it is rewound.
             enumFeat.Reset()
-            Dim pFeatureLayer As IFeature = enumFeat.Next
+            Dim pFeature As IFeature = enumFeat.Next
             ' And does not short-circuit, so IsDemo and DateIsExpired are both always called.
-            Return Not (IsDemo() And DateIsExpired()) And Not (pFeatureLayer Is Nothing)
+            Return Not (IsDemo() And DateIsExpired()) And Not (pFeature Is Nothing)
         End Get
     End Property
 

@@ -22,13 +22,13 @@ Public Class FilterForm
         InitializeComponent()
     End Sub
 
-    Public ReadOnly Property SourtoutList() As Object
+    Public ReadOnly Property SortoutList() As Object
         Get
             Return sSortoutList
         End Get
     End Property
 
-    Private Sub LCFilterForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FilterForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Get Key
         LCClassList.Text = "Z"
         Dim rk As RegistryKey = Registry.LocalMachine.OpenSubKey(RegRoot, True)

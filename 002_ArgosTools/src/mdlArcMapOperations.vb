@@ -27,35 +27,35 @@ Module mdlArcMapOperations
 
     Function GetWorkingCatalog() As String
         'Reading settings of working folder from registry
-        Dim pREgKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(AppROOT, True)
-        If pREgKey Is Nothing Then
-            pREgKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(AppROOT)
+        Dim pRegKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(AppROOT, True)
+        If pRegKey Is Nothing Then
+            pRegKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(AppROOT)
         End If
-        Dim WorkingCatalog As String = pREgKey.GetValue("WorkingCatalog", "c:\Argos")
+        Dim WorkingCatalog As String = pRegKey.GetValue("WorkingCatalog", "c:\Argos")
         'Check for  Access Db file
         If WorkingCatalog.IndexOf(".mdb") > 0 Then
             If Not IO.File.Exists(WorkingCatalog) Then
                 WorkingCatalog = "c:\Argos"
-                pREgKey.SetValue("WorkingCatalog", WorkingCatalog)
+                pRegKey.SetValue("WorkingCatalog", WorkingCatalog)
             End If
         End If
         'Create the catalog if necessary
         If Not IO.File.Exists(WorkingCatalog) AndAlso Not IO.Directory.Exists(WorkingCatalog) Then
             MkDir(WorkingCatalog)
         End If
-        pREgKey.Close()
+        pRegKey.Close()
         Return WorkingCatalog
     End Function
 
     Function GetGMTOffset() As Double
         'Reading GMTOffset from registry
-        Dim pREgKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(AppROOT, True)
-        If pREgKey Is Nothing Then
-            pREgKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(AppROOT)
+        Dim pRegKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(AppROOT, True)
+        If pRegKey Is Nothing Then
+            pRegKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(AppROOT)
         End If
         'Defining and adjusting GMTOffset
-        Dim GMTOffset As Double = CInt(pREgKey.GetValue("GMTOffset", 0)) / 10.0
-        pREgKey.Close()
+        Dim GMTOffset As Double = CInt(pRegKey.GetValue("GMTOffset", 0)) / 10.0
+        pRegKey.Close()
         Return GMTOffset
     End Function
 
