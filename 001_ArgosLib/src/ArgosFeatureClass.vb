@@ -16,7 +16,7 @@ Public Class ArgosFeatureClass
         CheckFCName(fcName)
         Try
             ' If no layer has this name, the open fails and the empty Catch skips the delete.
-            Dim tFC As IFeatureClass = pWorkspace.OpenFeatureClass(CStr(fcName))
+            Dim tFC As IFeatureClass = pWorkspace.OpenFeatureClass(fcName)
             Dim pDS As IDataset = tFC
             pDS.Rename("_tmp")
             pDS.Delete()
@@ -27,7 +27,6 @@ Public Class ArgosFeatureClass
         Dim aSpatRef As ISpatialReference
         Try
             Dim pSR As ISpatialReferenceFactory = New SpatialReferenceEnvironment
-            aSpatRef = New GeographicCoordinateSystem()
             ' The XY domain is set to -360 to 360 on both axes. If the WGS84 system cannot be
             ' built, the layer gets an unknown coordinate system.
             aSpatRef = pSR.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
@@ -39,7 +38,7 @@ Public Class ArgosFeatureClass
 
         pFields = CreateBasicFields(esriGeometryType.esriGeometryPoint, False, False, aSpatRef)
 
-        CreateFeatureClass = pWorkspace.CreateFeatureClass(CStr(fcName), pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+        CreateFeatureClass = pWorkspace.CreateFeatureClass(fcName, pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
         ' Fields are added after creation. AddField skips any name that already exists, so no
         ' field is duplicated.
         AddField(CreateFeatureClass, "PTT", "PTT", True, esriFieldType.esriFieldTypeInteger, 6, 0, 0)
@@ -263,9 +262,9 @@ EH:
         Dim sTmpName As String = FCName
         Do
             Try
-                Dim TmpFC As IFeatureClass = pWorkspace.OpenFeatureClass(sTmpName)
+                pWorkspace.OpenFeatureClass(sTmpName)
 
-                sTmpName = FCName & "_" & CInt(i)
+                sTmpName = FCName & "_" & i
                 i += 1
             Catch
                 FCName = sTmpName

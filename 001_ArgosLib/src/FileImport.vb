@@ -19,7 +19,6 @@ Public Class FileImport
         Dim objStreamVar As New System.IO.FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
         Dim vRecordType As String
         Dim vRecordArray() As String
-        Dim vFeatureSet As ESRI.ArcGIS.esriSystem.ISet
         Dim pDataset As ESRI.ArcGIS.Geodatabase.IDataset
         Dim pFeature As ESRI.ArcGIS.Geodatabase.IFeature
         Dim vDate As Date
@@ -73,7 +72,6 @@ Public Class FileImport
         pWorkspaceEdit.StartEditing(True)
         pWorkspaceEdit.StartEditOperation()
 
-        vFeatureSet = New ESRI.ArcGIS.esriSystem.Set
         While Not vRecordType Is Nothing
             If vRecordType.IndexOf("Date") <> -1 Then
                 CheckQualities = False
@@ -259,7 +257,6 @@ Public Class FileImport
         Dim vRecordTypeDummy() As String
         Dim CheckQualities As Boolean
         Dim vDroppedDataIndicator As Boolean
-        Dim vFeatureSet As ESRI.ArcGIS.esriSystem.ISet
         Dim pDataset As ESRI.ArcGIS.Geodatabase.IDataset
         Dim pFeature As ESRI.ArcGIS.Geodatabase.IFeature
         Dim vDate As Date
@@ -346,7 +343,6 @@ Public Class FileImport
         pWorkspaceEdit.StartEditing(True)
         pWorkspaceEdit.StartEditOperation()
 
-        vFeatureSet = New ESRI.ArcGIS.esriSystem.Set
         vRecordType = objReaderVar.ReadLine()
 
         While Not vRecordType Is Nothing
@@ -559,7 +555,6 @@ Public Class FileImport
 
         Dim MyPointFeatureClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
 
-        Dim vFeatureSet As ESRI.ArcGIS.esriSystem.ISet
         Dim vGroupArray As String()
         Dim pDataset As ESRI.ArcGIS.Geodatabase.IDataset
         Dim pFeature As ESRI.ArcGIS.Geodatabase.IFeature
@@ -637,7 +632,6 @@ Public Class FileImport
         pDataset = CType(MyPointFeatureClass, ESRI.ArcGIS.Geodatabase.IDataset)
         pWorkspaceEdit = CType(pDataset.Workspace, ESRI.ArcGIS.Geodatabase.IWorkspaceEdit)
 
-        vFeatureSet = New ESRI.ArcGIS.esriSystem.Set
 
         pWorkspaceEdit.StartEditing(True)
         pWorkspaceEdit.StartEditOperation()
@@ -832,9 +826,7 @@ Public Class FileImport
     ''' </summary>
     Private Shared Function CorrectDate(ByVal oldDate As String) As DateTime
         Dim dateFormatInfo As DateTimeFormatInfo = New CultureInfo("en-GB", False).DateTimeFormat
-        Dim newDate As DateTime = New DateTime
-        newDate = DateTime.Parse(oldDate, dateFormatInfo)
-        Return newDate
+        Return DateTime.Parse(oldDate, dateFormatInfo)
     End Function
 
 End Class

@@ -17,9 +17,6 @@ Public Class Reports
             Return Nothing
         End If
 
-        Dim pCursor As ICursor
-        pCursor = pFeatureClass.Search(Nothing, False)
-        Dim feature As IFeature
         Dim pCount As Integer = pFeatureClass.FeatureCount(Nothing)
         If pCount = 0 Then Return Nothing
 
@@ -210,7 +207,6 @@ Public Class Reports
 
         Dim pCursor As ICursor
         pCursor = pFeatureClass.Search(Nothing, False)
-        Dim feature As IFeature
 
 
         Dim pStatistics As IDataStatistics = New DataStatistics

@@ -76,7 +76,6 @@ Public Class ArgosToolsImportFile
 
     Public Sub OnClick() Implements ESRI.ArcGIS.SystemUI.ICommand.OnClick
 
-        Dim i As Byte
 
 
         Dim DlgForm As New DialogForm
@@ -178,7 +177,6 @@ Public Class ArgosToolsImportFile
             Dim pWorkspaceEdit As IWorkspaceEdit
 
 
-                i = 0
 
 
                 ' colFiles is 1-based. The edit session is opened on the workspace of the first

@@ -86,9 +86,9 @@ Public Class ArgosToolsLCFilter
         frm.SC.Enabled = False
         frm.MD.Enabled = False
         If frm.ShowDialog = DialogResult.OK Then
-            ' SortoutList carries the chosen classes. The fixed 60, 10 and 500I sit in the slots
+            ' SortoutList carries the chosen classes. The fixed 60, 10 and 500 sit in the slots
             ' where the other filters pass MS, SC and MD. A cancelled dialog runs nothing.
-            DrawFilteredData(enumFilterType.LCFilter, m_pApp, frm.SortoutList, 60, 10, 500I)
+            DrawFilteredData(enumFilterType.LCFilter, m_pApp, frm.SortoutList, 60, 10, 500)
         End If
         frm.Dispose()
     End Sub

@@ -67,7 +67,6 @@ Module mdlArcMapOperations
         Dim pContentsTOC As IContentsView
         Dim v As Object
         Dim pSet As ISet
-        Dim pMap As IMap
         Dim pStandAloneTable As IStandaloneTable
         Dim pStandalonetableCollection As IStandaloneTableCollection
         Dim pTable As ITable
@@ -75,7 +74,6 @@ Module mdlArcMapOperations
 
 
         pContentsTOC = pMxDoc.CurrentContentsView
-        pMap = pMxDoc.FocusMap
 
         Try
             pSet = pContentsTOC.SelectedItem
